@@ -515,7 +515,7 @@ Public Class ServiceMain
             mAC.CallProgramName = "eDocArrangement Service"
         End If
 
-        Dim vMailLog As New StructuredDataClass
+        Dim vMailLog As New BelvoRo.VB.StructuredDataClass
         Dim vMail As String = GetSendMailSetting(vName)
         With mMsg
             ' Msg1 receives the full job log. Msg2 is rebound to this run's vMailLog at level ALL
@@ -641,7 +641,7 @@ Public Class ServiceMain
                     vFindOpt = 0
                     If .Exists("chkScheduleSubFolder") = True Then
                         If .Thread("chkScheduleSubFolder").DataValue("Value") = "1" Then
-                            vFindOpt = FileSystemClass.eFindOption.SubFolder
+                            vFindOpt = FileSystemClass.eFindOption.SearchSubFolder
                         End If
                     End If
 
@@ -774,7 +774,7 @@ Public Class ServiceMain
 
     Private Sub CheckMailSend( _
             ByVal vName As String, _
-            ByRef vMailLog As StructuredDataClass _
+            ByRef vMailLog As BelvoRo.VB.StructuredDataClass _
         )
 
         With gDetailSet.Thread("\" & vName & "\")
@@ -818,7 +818,7 @@ Public Class ServiceMain
 
     Private Sub MailSend( _
             ByVal vName As String, _
-            ByRef vMailLog As StructuredDataClass _
+            ByRef vMailLog As BelvoRo.VB.StructuredDataClass _
         )
         Const C_StatusName As String = "Status"
         Const C_DateTimeName As String = "DateTime"
@@ -832,7 +832,7 @@ Public Class ServiceMain
             Dim vKey As String
             ' In error-only mode, the mail body lists only the ERR entries.
             If .Thread("chkProcMailErrOnly").DataValue("Value") = "1" Then
-                Dim vData As StructuredDataClass
+                Dim vData As BelvoRo.VB.StructuredDataClass
                 For Each vKey In vMailLog.RefDataKey
                     vData = vMailLog.Thread(vKey)
                     With vData

@@ -197,9 +197,30 @@ namespace eDocArrangeDll
         {
             m_ConnectionPointContainer = (global::System.Runtime.InteropServices.ComTypes.IConnectionPointContainer)connectionPointContainerObject;
         }
+        /// <summary>
+        /// Unadvises every sink and releases the connection point; the finalizer does the same for
+        /// a provider that was never disposed.
+        /// </summary>
+        void ReleaseConnection()
+        {
+            lock (this)
+            {
+                if (m_ConnectionPoint == null)
+                    return;
+                foreach (__MessageControlClass_SinkHelper eventSinkHelper in m_aEventSinkHelpers)
+                    m_ConnectionPoint.Unadvise(eventSinkHelper.m_dwCookie);
+                global::System.Runtime.InteropServices.Marshal.ReleaseComObject(m_ConnectionPoint);
+                m_ConnectionPoint = null;
+                m_aEventSinkHelpers = null;
+            }
+        }
+        ~__MessageControlClass_EventProvider()
+        {
+            ReleaseConnection();
+        }
         public void Dispose()
         {
-            this.Finalize();
+            this.ReleaseConnection();
             global::System.GC.SuppressFinalize(this);
         }
     }

@@ -79,6 +79,8 @@ Namespace BelvoRo.VB
             Attribute = 32
             CreationTime = 64
             LastWriteTime = 256
+            id_assign_alias_word = 512
+            id_assign_macro = 1024
         End Enum
 
         Public Event eFindFile(ByVal vFileName As String, ByVal vFolderName As String)

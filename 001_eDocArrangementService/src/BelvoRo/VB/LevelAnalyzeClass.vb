@@ -244,7 +244,7 @@ Public Class LevelAnalyzeClass
         Else
             ' When the text ends exactly at a tag, AddData is still called with no text on the
             ' current level.
-            CurrentThread.AddData()
+            CurrentThread.AddData("")
         End If
         CurrentThread = Nothing
         Exit Sub
