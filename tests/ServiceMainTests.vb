@@ -28,6 +28,7 @@ Public Class ServiceMainTests
 
     Public Sub New()
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", mConfig)
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & Path.Combine(mConfig, "eventlog"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -109,5 +110,118 @@ Public Class ServiceMainTests
 
         Assert.Contains("ERR" & vbTab & "フォルダ監視処理 (Job1) GetFileList_ファイル検索前", vLog)
         Assert.Contains("ファイル検索でエラーが発生しました。No such file or directory", vLog)
+    End Sub
+
+    <Fact>
+    Public Sub JobWithTheSQLiteListRunsOverItAndStopDeletesTheDatabase()
+        MakeFiles("a.xdw", "b.xdw")
+        WriteJobIni({}, "|[!Thread] = optProcFileListType = ", "||[!Thread] = 1 = ", "|||Value = True")
+
+        Dim vLog As String = RunJob("を終了しました")
+        Dim vDb As String = Path.Combine(IniFolder, "temp", "filelist", "eDocArrangement_FileList_" & Process.GetCurrentProcess.Id & ".db")
+
+        Assert.Equal({"a.xdw", "b.xdw"}, ReportedFiles(vLog))
+        Assert.True(File.Exists(vDb))
+        mService.Stop()
+        Assert.False(File.Exists(vDb))
+    End Sub
+
+    <Fact>
+    Public Sub FirstStartWritesTheTrialDates()
+        WriteJobIni({})
+
+        RunJob("を終了しました")
+
+        Dim vBasicSet As New DataClass
+        With New DataSaveLoadClass
+            .Load(vBasicSet, Path.Combine(IniFolder, "eDocArrangement.ini"), "BasicSet")
+        End With
+        Assert.Equal(Format(Today, "yyyy/MM/dd"), vBasicSet.DataValue("Date1"))
+        Assert.Equal(Format(Today.AddMonths(1), "yyyy/MM/dd"), vBasicSet.DataValue("Date2"))
+        Assert.Equal(Format(Today.AddMonths(1).AddDays(256 * 7), "yyyy/MM/dd"), vBasicSet.DataValue("Date3"))
+    End Sub
+
+    <Fact>
+    Public Sub ExpiredTrialLeavesTheTimerOffAndWritesTheEventLog()
+        MakeFiles("a.xdw")
+        WriteJobIni({"Date1 = 2020/01/01", "Date2 = 2020/02/01", "Date3 = " & Format(#2/1/2020#.AddDays(256 * 7), "yyyy/MM/dd")})
+
+        mService.Start()
+        Threading.Thread.Sleep(2000)
+
+        Assert.False(File.Exists(Path.Combine(IniFolder, "log", "Job1.log")))
+        Dim vEntries As String = String.Join("", Directory.GetFiles(Path.Combine(mConfig, "eventlog"), "*", SearchOption.AllDirectories).Select(Function(f) File.ReadAllText(f)))
+        Assert.Contains("この製品は、2020年02月01日まで動作します。", vEntries)
+    End Sub
+
+    Private Function MailIni(ByVal vPort As Integer, ByVal vAuthFlag As String, ByVal vListIndex As String, ByVal vErrOnly As String) As String()
+        Dim vCryption As New StringCryptionClass
+        vCryption.ReplaceTalbe = "AeFhUMKipX"
+        Return {"|[!Thread] = chkProcMailSw = ", "||Value = 1",
+            "|[!Thread] = chkProcMailErrOnly = ", "||Value = " & vErrOnly,
+            "|[!Thread] = txtProcMailSmtpServer = ", "||Text = 127.0.0.1",
+            "|[!Thread] = txtProcMailSmtpPort = ", "||Text = " & vPort,
+            "|[!Thread] = chkProcMailAuthFlag = ", "||Value = " & vAuthFlag,
+            "|[!Thread] = txtProcMailUser = ", "||Text = edoc",
+            "|txtProcMailPassword = " & vCryption.EnCryption("pass-word"),
+            "|[!Thread] = cboProcMailAuthType = ", "||ListIndex = " & vListIndex, "||[!Thread] = List = ", "|||0 = LOGIN", "|||1 = CRAM-MD5",
+            "|[!Thread] = txtProcMailTo = ", "||Text = a@example.com,b@example.com",
+            "|[!Thread] = txtProcMailFrom = ", "||Text = edoc@example.com",
+            "|[!Thread] = txtProcMailSubject = ", "||Text = 文書整理サービスからの処理結果の通知です",
+            "|[!Thread] = txtProcMailBody = ", "||Text = 処理結果"}
+    End Function
+
+    Private Function DecodeSubject(ByVal vMessage As String) As String
+        Dim vHeader As String = Text.RegularExpressions.Regex.Match(vMessage, "Subject: (.*?)\r\n(?!\t)", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
+        Return String.Concat(Text.RegularExpressions.Regex.Matches(vHeader, "=\?iso-2022-jp\?B\?(.*?)\?=").Cast(Of Text.RegularExpressions.Match).
+            Select(Function(m) Text.Encoding.GetEncoding("iso-2022-jp").GetString(Convert.FromBase64String(m.Groups(1).Value))))
+    End Function
+
+    <Fact>
+    Public Sub MailNoticeWithLoginCarriesEveryMessageOfTheJob()
+        MakeFiles("a.xdw")
+        Dim vServer As New SmtpListener("edoc", "pass-word")
+        WriteJobIni({}, MailIni(vServer.Port, "1", "0", "0"))
+
+        Dim vLog As String = RunJob("通知メールを送信しました。")
+        vServer.Wait()
+
+        Assert.Contains("AUTH LOGIN", vServer.Commands)
+        Assert.Equal({"RCPT TO:<a@example.com>", "RCPT TO:<b@example.com>"}, vServer.Commands.Where(Function(c) c.StartsWith("RCPT")))
+        Assert.Equal("文書整理サービスからの処理結果の通知です", DecodeSubject(vServer.Message))
+        Assert.Contains("処理結果" & vbCrLf, vServer.Message)
+        Assert.Contains("処理 (Job1) を開始します。", vServer.Message)
+        Assert.Contains("処理しました。FileName = " & Path.Combine(mDocs, "a.xdw"), vServer.Message)
+        Assert.Contains("処理 (Job1) を終了しました。", vServer.Message)
+    End Sub
+
+    <Fact>
+    Public Sub MailNoticeWithCramMd5InErrorOnlyModeCarriesOnlyTheErrLines()
+        MakeFiles("a.xdw")
+        Dim vGone As String = Path.Combine(mDocs, "gone.xdw")
+        Process.Start("ln", "-s " & Path.Combine(mDocs, "nothing") & " " & vGone).WaitForExit()
+        Dim vServer As New SmtpListener("edoc", "pass-word")
+        WriteJobIni({}, MailIni(vServer.Port, "1", "1", "1"))
+
+        Dim vLog As String = RunJob("通知メールを送信しました。")
+        vServer.Wait()
+
+        Assert.Contains("AUTH CRAM-MD5", vServer.Commands)
+        Assert.Contains("ファイルを開けません。FileName = " & vGone, vServer.Message)
+        Assert.DoesNotContain("処理しました。", vServer.Message)
+    End Sub
+
+    <Fact>
+    Public Sub FailedMailSendIsLoggedAndTheJobEnds()
+        MakeFiles("a.xdw")
+        Dim vClosed As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        vClosed.Start()
+        Dim vPort As Integer = CType(vClosed.LocalEndpoint, Net.IPEndPoint).Port
+        vClosed.Stop()
+        WriteJobIni({}, MailIni(vPort, "0", "0", "0"))
+
+        Dim vLog As String = RunJob("通知メール送信時にエラーが発生しました。")
+
+        Assert.Contains("ERR" & vbTab & "通知メール送信時にエラーが発生しました。", vLog)
     End Sub
 End Class

@@ -32,10 +32,10 @@ Public Class eDocArrangeClassTests
         mAC.EntryExecProc("Job1")
         mAC.ExecProc()
 
-        Assert.Equal({"OK Test : 処理 (Job1) を開始します。",
-                      "OK 処理しました。FileName = " & Path.Combine(mFolder, "a.xdw"),
-                      "ERR ファイルが見つかりません。FileName = " & Path.Combine(mFolder, "gone.xdw"),
-                      "OK Test : 処理 (Job1) を終了しました。"}, Messages)
+        Dim vMessages() As String = Messages()
+        Assert.Equal({"OK Test : 処理 (Job1) を開始します。", "OK 処理しました。FileName = " & Path.Combine(mFolder, "a.xdw")}, vMessages.Take(2))
+        Assert.StartsWith("ERR ファイルを開けません。FileName = " & Path.Combine(mFolder, "gone.xdw") & " ", vMessages(2))
+        Assert.Equal("OK Test : 処理 (Job1) を終了しました。", vMessages(3))
         Assert.Equal(4, File.ReadAllLines(Path.Combine(mFolder, "log", "Job1.log")).Length)
     End Sub
 
@@ -59,7 +59,7 @@ Public Class eDocArrangeClassTests
         mAC.ExecProc()
 
         Assert.Equal("OK 処理しました。FileName = " & FileSystemClass.AddYen(mFolder) & "a.xdw", Messages(1))
-        Assert.Equal("ERR ファイルが見つかりません。FileName = " & FileSystemClass.AddYen(mFolder) & "gone.xdw", Messages(2))
+        Assert.StartsWith("ERR ファイルを開けません。FileName = " & FileSystemClass.AddYen(mFolder) & "gone.xdw", Messages(2))
     End Sub
 
     <Fact>

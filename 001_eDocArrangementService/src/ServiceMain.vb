@@ -410,7 +410,7 @@ Public Class ServiceMain
                 ' days included. A system date earlier than Date1 is also rejected.
                 If vToDay > vExpirationDate1 Then
                     WriteEventLogError("この製品は、" & _
-                        Format(vExpirationDate1, "yyyy年mm月dd日") & _
+                        Format(CDate(vExpirationDate1), "yyyy年MM月dd日") & _
                         "まで動作します。" & vbCrLf & _
                         "有効期限をすぎています。製品を購入してください。[" & vToDay & "]")
                     Return False
@@ -418,7 +418,7 @@ Public Class ServiceMain
 
                 If vToDay < vLimitDate Then
                     WriteEventLogError("この製品は、" & _
-                        Format(vLimitDate, "yyyy年mm月dd日") & _
+                        Format(CDate(vLimitDate), "yyyy年MM月dd日") & _
                         "より前の日付では動作しません。" & vbCrLf & _
                         "製品を購入してください。[" & vToDay & "]")
                     Return False
@@ -598,6 +598,7 @@ Public Class ServiceMain
             mFileList = Nothing
             mFileCount = 0
             mUseDbFileList = False
+            mAC.DbFilePath = ""
 
             Try
                 If .Exists("optProcFileListType") = True Then

@@ -67,7 +67,8 @@ static int next_match(FIND_HANDLE *find, WIN32_FIND_DATA *data)
         char path[4096];
         struct stat info;
         snprintf(path, sizeof path, "%s/%s", find->folder, entry->d_name);
-        if (stat(path, &info) != 0)
+        /* A link whose target is gone is still an entry of the folder, as Windows lists it. */
+        if (stat(path, &info) != 0 && lstat(path, &info) != 0)
             continue;
         memset(data, 0, sizeof *data);
         data->fileAttributes = S_ISDIR(info.st_mode) ? FILE_ATTRIBUTE_DIRECTORY : FILE_ATTRIBUTE_NORMAL;

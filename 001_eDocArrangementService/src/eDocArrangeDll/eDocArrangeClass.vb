@@ -1,6 +1,6 @@
 ' Arranging one document is the work of a Windows document program that these machines lack, so
-' ExecProc hands it to no one: it reports each file of the job instead, OK for a file that exists
-' and ERR for one that is gone.
+' ExecProc hands it to no one: it reports each file of the job instead, OK for a file that it can
+' open and ERR for one that is gone or can't be opened.
 Namespace Global.eDocArrangeDll
 ''' <summary>
 ''' Runs the jobs of the loaded settings over the files collected for them, and reports through
@@ -141,11 +141,12 @@ Public Class eDocArrangeClass
                     mMsg.MessageOut("処理 (" & vName & ") を中止しました。", , "ERR")
                     Exit Sub
                 End If
-                If IO.File.Exists(vFile) = True Then
+                Try
+                    IO.File.OpenRead(vFile).Dispose()
                     mMsg.MessageOut("処理しました。FileName = " & vFile)
-                Else
-                    mMsg.MessageOut("ファイルが見つかりません。FileName = " & vFile, , "ERR")
-                End If
+                Catch ex As IO.IOException
+                    mMsg.MessageOut("ファイルを開けません。FileName = " & vFile & " " & ex.Message, , "ERR")
+                End Try
             Next vFile
 
             mMsg.MessageOut(mCallProgramName & " : 処理 (" & vName & ") を終了しました。")
