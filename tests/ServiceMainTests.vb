@@ -8,10 +8,10 @@ Public Class ServiceMainTests
 
     Private Class TestService
         Inherits ServiceMain
-        Public Sub Start()
+        Public Sub StartService()
             OnStart(Nothing)
         End Sub
-        Public Sub [Stop]()
+        Public Sub StopService()
             OnStop()
         End Sub
     End Class
@@ -32,7 +32,7 @@ Public Class ServiceMainTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        mService.Stop()
+        mService.StopService()
     End Sub
 
     ''' <summary>
@@ -64,7 +64,7 @@ Public Class ServiceMainTests
     ''' </summary>
     Private Function RunJob(ByVal vUntil As String) As String
         Dim vLog As String = Path.Combine(IniFolder, "log", "Job1.log")
-        mService.Start()
+        mService.StartService()
         For I As Integer = 1 To 100
             If File.Exists(vLog) AndAlso ReadSjis(vLog).Contains(vUntil) Then Exit For
             Threading.Thread.Sleep(100)
@@ -122,7 +122,7 @@ Public Class ServiceMainTests
 
         Assert.Equal({"a.xdw", "b.xdw"}, ReportedFiles(vLog))
         Assert.True(File.Exists(vDb))
-        mService.Stop()
+        mService.StopService()
         Assert.False(File.Exists(vDb))
     End Sub
 
@@ -146,7 +146,7 @@ Public Class ServiceMainTests
         MakeFiles("a.xdw")
         WriteJobIni({"Date1 = 2020/01/01", "Date2 = 2020/02/01", "Date3 = " & Format(#2/1/2020#.AddDays(256 * 7), "yyyy/MM/dd")})
 
-        mService.Start()
+        mService.StartService()
         Threading.Thread.Sleep(2000)
 
         Assert.False(File.Exists(Path.Combine(IniFolder, "log", "Job1.log")))
