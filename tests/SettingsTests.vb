@@ -1,5 +1,5 @@
 ''' <summary>
-''' DataSaveLoadClass reading an ini as ServiceMain.StartProc does.
+''' DataSaveLoadClass reading an ini, as ServiceMain.StartProc loads it.
 ''' </summary>
 Public Class SettingsTests
 
@@ -22,13 +22,7 @@ Public Class SettingsTests
         Dim vProcSet As New DataClass
         Dim vDetailSet As New DataClass
 
-        With New DataSaveLoadClass
-            .Load(vProcSet, vIni, "ProcSet")
-            For Each vKey As String In vProcSet.Key
-                .LoadOptionOfThreadKey.AddData("", "\" & vKey & "\")
-            Next
-            .Load(vDetailSet, vIni, "DetailSet")
-        End With
+        eDocArrangeDll.eDocArrangeClass.LoadSetting(vIni, New DataClass, vProcSet, New DataClass, vDetailSet)
 
         Assert.Equal("職務1", vProcSet.DataValue("Job1"))
         Assert.False(vDetailSet.Exists("\Other\"))

@@ -281,17 +281,7 @@ Public Class ServiceMain
             gIniFilePath = .GetIniFilePathForOpen
         End With
 
-        With New DataSaveLoadClass
-            .Load(gBasicSet, gIniFilePath, "BasicSet")
-            .Load(gProcSet, gIniFilePath, "ProcSet")
-            ' ProcSet must be loaded first. Each job key is registered as "\key\" before DetailSet
-            ' is loaded, and gDetailSet is later read with that same path form.
-            For Each vKey As String In gProcSet.Key
-                .LoadOptionOfThreadKey.AddData("", "\" & vKey & "\")
-            Next vKey
-            .Load(gProcPropertySet, gIniFilePath, "ProcPropertySet")
-            .Load(gDetailSet, gIniFilePath, "DetailSet")
-        End With
+        eDocArrangeClass.LoadSetting(gIniFilePath, gBasicSet, gProcSet, gProcPropertySet, gDetailSet)
 
         ' Runs before AppDateCheck so that an installation with no Date1 gets its trial dates
         ' before they are checked.

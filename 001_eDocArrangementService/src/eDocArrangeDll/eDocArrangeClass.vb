@@ -78,24 +78,35 @@ Public Class eDocArrangeClass
     '************************************************************************************************
     '* 関数名  : AllLoadSetting
     '*
-    '* 機能    : ini ファイルの BasicSet, ProcSet, ProcPropertySet, DetailSet を読み込む
+    '* 機能    : ini ファイルの設定を読み込み、そのパスを保持する
     '************************************************************************************************
     Public Sub AllLoadSetting(ByVal vIniFilePath As String, ByVal vFlag As Boolean)
-        Dim vBasicSet As New Global.eDocArrangementService.BelvoRo.VB.DataClass
-        Dim vProcPropertySet As New Global.eDocArrangementService.BelvoRo.VB.DataClass
-
         mIniFilePath = vIniFilePath
         mProcSet = New Global.eDocArrangementService.BelvoRo.VB.DataClass
         mDetailSet = New Global.eDocArrangementService.BelvoRo.VB.DataClass
+        LoadSetting(vIniFilePath, New Global.eDocArrangementService.BelvoRo.VB.DataClass, mProcSet, New Global.eDocArrangementService.BelvoRo.VB.DataClass, mDetailSet)
+    End Sub
 
+    ''' <summary>
+    ''' Loads BasicSet, ProcSet, ProcPropertySet and DetailSet of an ini with DataSaveLoadClass.
+    ''' </summary>
+    Public Shared Sub LoadSetting( _
+            ByVal vIniFilePath As String, _
+            ByVal vBasicSet As Global.eDocArrangementService.BelvoRo.VB.DataClass, _
+            ByVal vProcSet As Global.eDocArrangementService.BelvoRo.VB.DataClass, _
+            ByVal vProcPropertySet As Global.eDocArrangementService.BelvoRo.VB.DataClass, _
+            ByVal vDetailSet As Global.eDocArrangementService.BelvoRo.VB.DataClass _
+        )
         With New Global.eDocArrangementService.BelvoRo.VB.DataSaveLoadClass
             .Load(vBasicSet, vIniFilePath, "BasicSet")
-            .Load(mProcSet, vIniFilePath, "ProcSet")
-            For Each vKey As String In mProcSet.Key
+            .Load(vProcSet, vIniFilePath, "ProcSet")
+            ' ProcSet must be loaded first. Each job key is registered as "\key\" before DetailSet
+            ' is loaded, and the DetailSet is later read with that same path form.
+            For Each vKey As String In vProcSet.Key
                 .LoadOptionOfThreadKey.AddData("", "\" & vKey & "\")
             Next vKey
             .Load(vProcPropertySet, vIniFilePath, "ProcPropertySet")
-            .Load(mDetailSet, vIniFilePath, "DetailSet")
+            .Load(vDetailSet, vIniFilePath, "DetailSet")
         End With
     End Sub
 
