@@ -34,12 +34,12 @@ Public Class ScheduleTests
     <Fact>
     Public Sub FixedTimeJobIsDueOnceItsTimeHasPassed()
         Dim vSchedule As New ScheduleClass
-        Dim vAt As Date = Now.AddSeconds(1)
+        Dim vAt As Date = Now.AddSeconds(2)
         vSchedule.EntryJob("Job1", ScheduleClass.enumTimerType.Time, Format(vAt, "HH:mm:ss"))
 
         vSchedule.NextTime()
         Assert.Equal("", vSchedule.CheckSchedule)
-        Threading.Thread.Sleep(1100)
+        Threading.Thread.Sleep(2100)
         vSchedule.NextTime()
         Assert.Equal("Job1", vSchedule.CheckSchedule)
     End Sub
