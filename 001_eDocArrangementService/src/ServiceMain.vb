@@ -607,8 +607,6 @@ Public Class ServiceMain
                             ' mAC reads from the same database. An empty path tells it to use the
                             ' in-memory FileList.
                             mAC.DbFilePath = mDbFilePath
-                        Else
-                            mAC.DbFilePath = ""
                         End If
                     End With
                 End If
