@@ -3,8 +3,9 @@
 ' knows are the files of one folder, named by the environment variable SERVICE_STANDIN_FOLDER
 ' (default /var/lib/service-standin): the file's name is the service name, its first line the
 ' path of the service's exe. Start runs that exe under mono-service with the lock file
-' <folder>/<name>.lock, Stop sends SIGTERM to the process id in the lock file, and the service is
-' Running while that process lives, Stopped otherwise.
+' <folder>/<name>.lock, and Stop sends SIGTERM to the process id in the lock file. While that
+' process lives the service is StartPending until mono-service has returned from OnStart, which it
+' shows by handling SIGTERM from then on, and Running after that; Stopped otherwise.
 Namespace Global.System.ServiceProcess
 
     Public Enum ServiceControllerStatus
@@ -43,9 +44,11 @@ Namespace Global.System.ServiceProcess
                 Dim vPid As Integer
                 If IO.File.Exists(LockFile) AndAlso Integer.TryParse(IO.File.ReadAllText(LockFile).Trim, vPid) Then
                     Try
-                        Diagnostics.Process.GetProcessById(vPid).Dispose()
+                        ' SigCgt: the signals the process handles, bit n-1 for signal n (SIGTERM, 15: &H4000).
+                        Dim vSigCgt As String = IO.File.ReadAllLines("/proc/" & vPid & "/status").First(Function(l) l.StartsWith("SigCgt:"))
+                        If (Convert.ToInt64(vSigCgt.Substring(7).Trim, 16) And &H4000) = 0 Then Return ServiceControllerStatus.StartPending
                         Return ServiceControllerStatus.Running
-                    Catch ex As ArgumentException
+                    Catch ex As IO.IOException
                     End Try
                 End If
                 Return ServiceControllerStatus.Stopped
