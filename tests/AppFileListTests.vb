@@ -21,6 +21,27 @@ Public Class AppFileListTests
         Assert.Empty(ReadFileNames(vDb))
     End Sub
 
+    <Fact>
+    Public Sub InsertAfterARankQueryAndAClearedItemListKeepsEachValueWithItsColumn()
+        Dim vList As New AppFileListClass(Path.Combine(NewTempFolder(), "list.db"))
+        Dim vSql As New SqlCreateClass(New SqlModuleSQLite, vList.SQL)
+        vSql.AddTable("FileList")
+        vSql.CreateRank("ProcNo", "ProcNo", "1", {"ProcName"}, {SqlCreateClass.enumOrder.ASC}, "select ProcNo from ProcNo")
+        vSql.PushItemAndValue("FileName", "a.xdw")
+        vSql.PushItemAndValue("No", "1")
+        vSql.ClearItemAndValue()
+
+        vSql.PushItemAndValue("No", "1,000", SqlCreateClass.enumDataType.T_NUMERIC)
+        vSql.PushItemAndValue("FileName", "b.xdw")
+        vList.SQL.ExecuteNonQuery(vSql.CreateInsert)
+
+        Dim vRows As New List(Of String)
+        vList.SQL.Read(Sub(vReader, vLine) vRows.Add(vReader.GetString("FileName") & " " & vReader.GetString("No")), "select FileName, cast(No as text) as No from FileList")
+        vList.DisConnect()
+        Assert.Equal({"b.xdw 1000"}, vRows)
+        Assert.Equal("'2020-01-02 10''00'", New SqlModuleSQLite().EscapeDateTime("2020/01/02 10'00"))
+    End Sub
+
     Private Function ReadFileNames(ByVal vDb As String) As List(Of String)
         Dim vNames As New List(Of String)
         Dim vSQL As New SQLiteClass(vDb)

@@ -43,4 +43,14 @@ Public Class MessageControlTests
         Assert.Equal("b", vList.ThreadOfNumber(1).DataValue("Message"))
         Assert.Equal("a", vList.ThreadOfNumber(2).DataValue("Message"))
     End Sub
+
+    <Fact>
+    Public Sub NamedEntriesAreFoundByNumberAndCopied()
+        Dim vList As New StructuredDataClass
+        vList.CreateThread("Job1").AddData("a", "Message")
+
+        Assert.True(vList.ExistsOfPathForNumber("\1\"))
+        Assert.False(vList.ExistsOfNo(2))
+        Assert.Equal("a", vList.Clone().Thread("Job1").DataValue("Message"))
+    End Sub
 End Class

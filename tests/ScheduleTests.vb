@@ -43,4 +43,15 @@ Public Class ScheduleTests
         vSchedule.NextTime()
         Assert.Equal("Job1", vSchedule.CheckSchedule)
     End Sub
+
+    <Fact>
+    Public Sub WeekdayJobShiftedByADayIsDueOnTheShiftedDay()
+        Dim vSchedule As New ScheduleClass
+        Dim vAt As Date = Now.AddSeconds(1)
+        vSchedule.EntryJob("Job1", ScheduleClass.enumTimerType.DayOfWeekTime, Format(vAt, "HH:mm:ss"), "日月火水木金土"(vAt.AddDays(-1).DayOfWeek), 0, 1)
+
+        Threading.Thread.Sleep(1100)
+        vSchedule.NextTime()
+        Assert.Equal("Job1", vSchedule.CheckSchedule)
+    End Sub
 End Class

@@ -27,7 +27,8 @@ Public Class ServiceControlTests
         Assert.True(vControl.Exists)
         Assert.Equal(ServiceControlClass.enStatus.Sotpped, vControl.Status)
         vControl.StartService()
-        WaitFor(vControl, ServiceControlClass.enStatus.Running)
+        ' Each read of Status asks anew, so polling it sees the service come up.
+        Assert.True(Threading.SpinWait.SpinUntil(Function() vControl.Status = ServiceControlClass.enStatus.Running, 30000), "no Running in 30 s")
         vControl.StopService()
         WaitFor(vControl, ServiceControlClass.enStatus.Sotpped)
 

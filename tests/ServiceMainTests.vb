@@ -36,18 +36,26 @@ Public Class ServiceMainTests
     End Sub
 
     ''' <summary>
-    ''' An ini with one job, Job1, run every second over mDocs; vDetail adds lines to its thread.
+    ''' The DetailSet thread of a job run every second over vFolder.
     ''' </summary>
-    Private Sub WriteJobIni(ByVal vBasicSet() As String, ByVal ParamArray vDetail() As String)
-        Dim vLines As New List(Of String)({"[!LABEL_BasicSet]"})
-        vLines.AddRange(vBasicSet)
-        vLines.AddRange({"[!LABEL_ProcSet]", "Job1 = Job1", "[!LABEL_DetailSet]", "[!Thread] = \Job1\ = Job1",
+    Private Function JobThread(ByVal vName As String, ByVal vFolder As String) As String()
+        Return {"[!Thread] = \" & vName & "\ = " & vName,
             "|[!Thread] = chkProcScheduleSw = ", "||Value = 1",
             "|[!Thread] = optScheduleSetting = ", "||[!Thread] = 0 = ", "|||Value = True",
             "|[!Thread] = txtScheduleIntervalHour = ", "||Text = 0",
             "|[!Thread] = txtScheduleIntervalMinute = ", "||Text = 0",
             "|[!Thread] = txtScheduleIntervalSecond = ", "||Text = 1",
-            "|[!Thread] = lstScheduleFolder = ", "||[!Thread] = List = ", "|||0 = " & mDocs})
+            "|[!Thread] = lstScheduleFolder = ", "||[!Thread] = List = ", "|||0 = " & vFolder}
+    End Function
+
+    ''' <summary>
+    ''' An ini with one job, Job1, run every second over mDocs; vDetail adds lines to its thread.
+    ''' </summary>
+    Private Sub WriteJobIni(ByVal vBasicSet() As String, ByVal ParamArray vDetail() As String)
+        Dim vLines As New List(Of String)({"[!LABEL_BasicSet]"})
+        vLines.AddRange(vBasicSet)
+        vLines.AddRange({"[!LABEL_ProcSet]", "Job1 = Job1", "[!LABEL_DetailSet]"})
+        vLines.AddRange(JobThread("Job1", mDocs))
         vLines.AddRange(vDetail)
         WriteIni(Path.Combine(IniFolder, "eDocArrangement.ini"), vLines.ToArray)
     End Sub
@@ -60,10 +68,10 @@ Public Class ServiceMainTests
     End Sub
 
     ''' <summary>
-    ''' Starts the service and returns Job1's log once it holds vUntil (10 seconds at most).
+    ''' Starts the service and returns the job's log once it holds vUntil (10 seconds at most).
     ''' </summary>
-    Private Function RunJob(ByVal vUntil As String) As String
-        Dim vLog As String = Path.Combine(IniFolder, "log", "Job1.log")
+    Private Function RunJob(ByVal vUntil As String, Optional ByVal vJob As String = "Job1") As String
+        Dim vLog As String = Path.Combine(IniFolder, "log", vJob & ".log")
         mService.StartService()
         For I As Integer = 1 To 100
             If File.Exists(vLog) AndAlso ReadSjis(vLog).Contains(vUntil) Then Exit For
@@ -127,6 +135,23 @@ Public Class ServiceMainTests
     End Sub
 
     <Fact>
+    Public Sub JobAfterASQLiteListJobRunsOverItsOwnFiles()
+        Dim vDocs2 As String = NewTempFolder()
+        MakeFiles("a.xdw")
+        File.WriteAllText(Path.Combine(vDocs2, "b.xdw"), "")
+        Dim vLines As New List(Of String)({"[!LABEL_ProcSet]", "Job1 = Job1", "Job2 = Job2", "[!LABEL_DetailSet]"})
+        vLines.AddRange(JobThread("Job1", mDocs))
+        vLines.AddRange({"|[!Thread] = optProcFileListType = ", "||[!Thread] = 1 = ", "|||Value = True"})
+        vLines.AddRange(JobThread("Job2", vDocs2))
+        WriteIni(Path.Combine(IniFolder, "eDocArrangement.ini"), vLines.ToArray)
+
+        Dim vLog As String = RunJob("を終了しました", "Job2")
+
+        Assert.Contains("処理しました。FileName = " & Path.Combine(vDocs2, "b.xdw"), vLog)
+        Assert.DoesNotContain("a.xdw", vLog)
+    End Sub
+
+    <Fact>
     Public Sub FirstStartWritesTheTrialDates()
         WriteJobIni({})
 
@@ -187,6 +212,7 @@ Public Class ServiceMainTests
         vServer.Wait()
 
         Assert.Contains("AUTH LOGIN", vServer.Commands)
+        Assert.Contains("MAIL FROM:<edoc@example.com>", vServer.Commands)
         Assert.Equal({"RCPT TO:<a@example.com>", "RCPT TO:<b@example.com>"}, vServer.Commands.Where(Function(c) c.StartsWith("RCPT")))
         Assert.Equal("文書整理サービスからの処理結果の通知です", DecodeSubject(vServer.Message))
         Assert.Contains("処理結果" & vbCrLf, vServer.Message)

@@ -31,4 +31,33 @@ Public Class SettingsTests
             Assert.Equal("C:\文書", .Thread("lstScheduleFolder").Thread("List").DataValue("0"))
         End With
     End Sub
+
+    <Fact>
+    Public Sub BinaryLoadReadsASavedDataClassAndRefusesAnyOtherType()
+        Dim vFile As String = Path.Combine(NewTempFolder(), "data.bin")
+        Dim vSaved As New DataClass
+        vSaved.CreateThread("Job1").AddData("1", "Value")
+        DataSaveLoadClass.BinarySave(vSaved, vFile)
+        Dim vLoaded As DataClass = Nothing
+
+        DataSaveLoadClass.BinaryLoad(vLoaded, vFile)
+        Assert.Equal("1", vLoaded.Thread("Job1").DataValue("Value"))
+
+        Using vStream As New FileStream(vFile, FileMode.Create)
+            Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(vStream, New Version(1, 2))
+        End Using
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() DataSaveLoadClass.BinaryLoad(vLoaded, vFile))
+    End Sub
+
+    <Fact>
+    Public Sub PositionsAreCheckedByNumberAndAMissingKeyIsNotSwapped()
+        Dim vData As New DataClass
+        vData.AddData("1", "a")
+        vData.AddData("2", "b")
+
+        Assert.True(vData.ExistsOfNo(2))
+        Assert.False(vData.ExistsOfNo(3))
+        vData.SwapData("a", "missing")
+        Assert.Equal({"a", "b"}, vData.Key.Cast(Of String))
+    End Sub
 End Class

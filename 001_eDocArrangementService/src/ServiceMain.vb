@@ -214,11 +214,14 @@ Public Class ServiceMain
             With gcSchedule
                 ' The timer fires every second, but a run can take much longer. A tick that
                 ' arrives while a run is in progress returns at once, so jobs run one after
-                ' another.
-                If mNowExec = True Then
-                    Exit Sub
-                End If
-                mNowExec = True
+                ' another. The check and the set are one step under a lock, since ticks come on pool
+                ' threads.
+                SyncLock Timer1
+                    If mNowExec = True Then
+                        Exit Sub
+                    End If
+                    mNowExec = True
+                End SyncLock
 
                 .NextTime()
 

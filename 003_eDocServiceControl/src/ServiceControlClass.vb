@@ -41,6 +41,8 @@ Public Class ServiceControlClass
             If mServiceCtrl Is Nothing Then
                 Return enStatus.Unload
             Else
+                ' The controller keeps the status it last read, so it is read again each time.
+                mServiceCtrl.Refresh()
                 Return mServiceCtrl.Status
             End If
         End Get
@@ -58,7 +60,7 @@ Public Class ServiceControlClass
             Dim b As Boolean = False
 
             For index As Integer = 0 To ctrl.Length - 1
-                If ctrl(index).ServiceName = vServiceName Then
+                If String.Equals(ctrl(index).ServiceName, vServiceName, StringComparison.OrdinalIgnoreCase) Then
                     b = True
                 End If
             Next

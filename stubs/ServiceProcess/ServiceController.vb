@@ -5,7 +5,8 @@
 ' path of the service's exe. Start runs that exe under mono-service with the lock file
 ' <folder>/<name>.lock, and Stop sends SIGTERM to the process id in the lock file. While that
 ' process lives the service is StartPending until mono-service has returned from OnStart, which it
-' shows by handling SIGTERM from then on, and Running after that; Stopped otherwise.
+' shows by handling SIGTERM from then on, and Running after that; Stopped otherwise. As with the
+' real class, Status keeps the value it first read until Refresh is called.
 Namespace Global.System.ServiceProcess
 
     Public Enum ServiceControllerStatus
@@ -21,6 +22,7 @@ Namespace Global.System.ServiceProcess
     Public Class ServiceController
 
         Private mServiceName As String
+        Private mStatus As ServiceControllerStatus?
 
         Public Sub New(ByVal name As String, ByVal machineName As String)
             mServiceName = name
@@ -41,19 +43,28 @@ Namespace Global.System.ServiceProcess
 
         Public ReadOnly Property Status() As ServiceControllerStatus
             Get
-                Dim vPid As Integer
-                If IO.File.Exists(LockFile) AndAlso Integer.TryParse(IO.File.ReadAllText(LockFile).Trim, vPid) Then
-                    Try
-                        ' SigCgt: the signals the process handles, bit n-1 for signal n (SIGTERM, 15: &H4000).
-                        Dim vSigCgt As String = IO.File.ReadAllLines("/proc/" & vPid & "/status").First(Function(l) l.StartsWith("SigCgt:"))
-                        If (Convert.ToInt64(vSigCgt.Substring(7).Trim, 16) And &H4000) = 0 Then Return ServiceControllerStatus.StartPending
-                        Return ServiceControllerStatus.Running
-                    Catch ex As IO.IOException
-                    End Try
-                End If
-                Return ServiceControllerStatus.Stopped
+                If mStatus Is Nothing Then mStatus = ReadStatus()
+                Return mStatus.Value
             End Get
         End Property
+
+        Public Sub Refresh()
+            mStatus = Nothing
+        End Sub
+
+        Private Function ReadStatus() As ServiceControllerStatus
+            Dim vPid As Integer
+            If IO.File.Exists(LockFile) AndAlso Integer.TryParse(IO.File.ReadAllText(LockFile).Trim, vPid) Then
+                Try
+                    ' SigCgt: the signals the process handles, bit n-1 for signal n (SIGTERM, 15: &H4000).
+                    Dim vSigCgt As String = IO.File.ReadAllLines("/proc/" & vPid & "/status").First(Function(l) l.StartsWith("SigCgt:"))
+                    If (Convert.ToInt64(vSigCgt.Substring(7).Trim, 16) And &H4000) = 0 Then Return ServiceControllerStatus.StartPending
+                    Return ServiceControllerStatus.Running
+                Catch ex As IO.IOException
+                End Try
+            End If
+            Return ServiceControllerStatus.Stopped
+        End Function
 
         Public Sub Start()
             Dim vExe As String = IO.File.ReadAllLines(IO.Path.Combine(Folder, mServiceName))(0).Trim
@@ -68,6 +79,7 @@ Namespace Global.System.ServiceProcess
         Public Sub WaitForStatus(ByVal desiredStatus As ServiceControllerStatus)
             Do Until Status = desiredStatus
                 Threading.Thread.Sleep(250)
+                Refresh()
             Loop
         End Sub
 

@@ -387,7 +387,7 @@ Public Class DataClass
         If (mData(vKey).GetType.Name = "DataClass") Then
             mData(vKey) = Value
             Value.Parent = Me
-            Value.LevelNo = Me.LevelNo
+            Value.LevelNo = Me.LevelNo + 1
             Value.Name = vKey
         Else
             Throw New Exception("スレッドタイプ以外は設定できません。(StructuredDataClass Thread)")
@@ -780,7 +780,7 @@ Public Class DataClass
         Return mData.Contains(vKey)
     End Function
     Public Function ExistsOfNo(ByRef vKey As Integer) As Boolean
-        Return mKey.Contains(vKey)
+        Return vKey >= 1 And vKey <= mKey.Count
     End Function
 
 #Region "パス指定メソッド群"
@@ -881,7 +881,7 @@ Public Class DataClass
         ElseIf (vType = eValueType.StringX) Then
             lKey1 = Me.DataNo(vKey1) - 1 : lKey2 = Me.DataNo(vKey2) - 1
         End If
-        If (lKey1 = -1) Or (lKey2 = -1) Then
+        If (lKey1 < 0) Or (lKey2 < 0) Then
             Exit Sub
         End If
         ' Only the order changes; each value stays with its key.

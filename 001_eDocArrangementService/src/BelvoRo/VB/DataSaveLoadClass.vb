@@ -29,21 +29,35 @@ Public Class DataSaveLoadClass
 
     Shared Sub BinarySave(ByRef vData As DataClass, ByRef vFileName As String)
         Dim bf As New BinaryFormatter
-        Dim fs As New FileStream(vFileName, System.IO.FileMode.Create)
-
-        bf.Serialize(fs, vData)
-        fs.Close()
+        Using fs As New FileStream(vFileName, System.IO.FileMode.Create)
+            bf.Serialize(fs, vData)
+        End Using
 
     End Sub
 
     Shared Sub BinaryLoad(ByRef vData As DataClass, ByRef vFileName As String)
-        Dim bf As New BinaryFormatter
-        Dim fs As New FileStream(vFileName, System.IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-
-        vData = DirectCast(bf.Deserialize(fs), DataClass)
-        fs.Close()
+        Dim bf As New BinaryFormatter With {.Binder = New DataClassBinder}
+        Using fs As New FileStream(vFileName, System.IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            vData = DirectCast(bf.Deserialize(fs), DataClass)
+        End Using
 
     End Sub
+
+    ''' <summary>
+    ''' Lets BinaryLoad create only the types that a saved DataClass is made of: this assembly's
+    ''' classes, Hashtable and ArrayList. Any other type in the file is refused before it is created.
+    ''' </summary>
+    Private Class DataClassBinder
+        Inherits Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim vType As Type = GetType(DataClass).Assembly.GetType(typeName)
+            If vType Is Nothing AndAlso (typeName = GetType(Hashtable).FullName OrElse typeName = GetType(ArrayList).FullName) Then
+                vType = GetType(Hashtable).Assembly.GetType(typeName)
+            End If
+            If vType Is Nothing Then Throw New Runtime.Serialization.SerializationException("読み込めない型です。Type = " & typeName)
+            Return vType
+        End Function
+    End Class
 
     Public Sub Save(ByRef vData As DataClass, Optional ByRef vFileName As String = "", Optional ByRef vLabel As String = "")
         Dim call_back As New DataClass.DelegateVisit(AddressOf SaveVisit)
@@ -253,7 +267,7 @@ Public Class DataSaveLoadClass
     End Sub
 
     Private Sub ReadStringOfLabelMode(ByRef vString As String, ByRef vLabel As String)
-        Dim line_no As Short = 0
+        Dim line_no As Integer = 0
         Dim Str As String
         Dim catch_str As Boolean
 

@@ -17,7 +17,7 @@ Public Class FileStreamClass
             Return mData
         End Get
         Set(ByVal Value As ArrayList)
-            If mData Is Nothing = False Then mData.Clear()
+            If mData Is Nothing = False AndAlso mData IsNot Value Then mData.Clear()
             mData = Value
         End Set
     End Property

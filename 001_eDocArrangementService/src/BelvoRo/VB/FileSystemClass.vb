@@ -251,6 +251,9 @@ Namespace BelvoRo.VB
                                 'さらに下位のフォルダ、ファイルを取得するようになっていれば、フォルダを再起的に開く
                                 If (mFindOption And eFindOption.SearchSubFolder) = eFindOption.SearchSubFolder Then
                                     GetFilesWithEvents(IO.Path.Combine(vFolder, vData.fileName), vFile)
+                                    If mCancelGetFilesWithEvents = True Then
+                                        Exit Sub
+                                    End If
                                 End If
 
                             End If

@@ -17,6 +17,9 @@ Public Class LevelAnalyzeClass
     Private mStartString As String
     ''' <summary>解析対象文字列</summary>
     Private mEndString As String
+    ''' <summary>開始・終了文字列の正規表現（RegEx が False ならエスケープしたもの）</summary>
+    Private mStartPattern As String
+    Private mEndPattern As String
     ''' <summary>解析除去対象文字列</summary>
     Private mDeleteString As String = ""
     ''' <summary>
@@ -163,16 +166,15 @@ Public Class LevelAnalyzeClass
             Exit Sub
         End If
 
-        ' The escaped form is stored back into the fields, so StartString and EndString return the
-        ' escaped text after this call.
-        If mRegEx = False Then
-            mStartString = Quotemeta(mStartString)
-            mEndString = Quotemeta(mEndString)
-        End If
+        ' The escaped form goes to the patterns only, so StartString and EndString keep the given
+        ' text, and a later call that reuses them escapes them only once.
+        mStartPattern = If(mRegEx, mStartString, Quotemeta(mStartString))
+        mEndPattern = If(mRegEx, mEndString, Quotemeta(mEndString))
 
 
         ' Fills mAnalyzeData with one entry per tag match, each holding Type, AllString and a
-        ' 1-based StartPoint.
+        ' 1-based StartPoint. Entries of an earlier call are dropped first.
+        mAnalyzeData.Clear()
         PreAnalyze()
 
         ' Must run before PreAnalyzeCheck so that dropping unpaired tags can make the counts
@@ -300,7 +302,7 @@ L0:
     ''' </summary>
     Private Sub PreAnalyze()
         ' Compared after escaping, so tags that are equal in plain mode stay equal.
-        If mStartString = mEndString Then
+        If mStartPattern = mEndPattern Then
             PreAnalyze_Sub2()
         Else
             PreAnalyze_Sub1()
@@ -318,11 +320,11 @@ L0:
 
         ' Matches do not overlap, and at each position the start pattern is tried before the end
         ' pattern.
-        rgx = New System.Text.RegularExpressions.Regex(mStartString & "|" & mEndString)
+        rgx = New System.Text.RegularExpressions.Regex(mStartPattern & "|" & mEndPattern)
         mc = rgx.Match(mTargetString)
         Do While mc.Success = True
             tg = mAnalyzeData.CreateThread
-            wkRgx = New System.Text.RegularExpressions.Regex(mStartString)
+            wkRgx = New System.Text.RegularExpressions.Regex(mStartPattern)
             wkMc = wkRgx.Match(mc.Value)
             ' A match is a Start only if the start pattern's first match in it is the whole match.
             ' For example, with start "b>" and end "</b>", the match "</b>" contains "b>" but
@@ -330,6 +332,7 @@ L0:
             If wkMc.Success = True Then
                 If mc.Value = wkMc.Value Then
                     tg.AddData("Start", "Type")
+                    tg.AddData(mc.Value, "AllString")
                     ' StartPoint is made 1-based to suit Mid.
                     tg.AddData(mc.Index + 1, "StartPoint")
                 Else
@@ -359,7 +362,7 @@ L0:
 
         Dim target As Boolean = False
 
-        rgx = New System.Text.RegularExpressions.Regex(mStartString)
+        rgx = New System.Text.RegularExpressions.Regex(mStartPattern)
 
         mc = rgx.Match(mTargetString)
         Do While mc.Success = True

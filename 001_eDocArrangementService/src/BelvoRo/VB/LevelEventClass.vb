@@ -90,14 +90,16 @@ Public Class LevelEventClass
     ''' <param name="vString">文字列</param>
     ''' <param name="vLevel">レベル</param>
     Public Sub PushString(ByRef vString As String, ByRef vLevel As Short)
-        ' A same or deeper level is only buffered. A shallower level first flushes the level just
-        ' left.
+        ' A same or deeper level is only buffered. A shallower level first flushes each level left,
+        ' from the deepest up.
         If mPreviousLevel = vLevel Then
             Call Push(vString, CStr(vLevel))
         ElseIf mPreviousLevel < vLevel Then
             Call Push(vString, CStr(vLevel))
         ElseIf mPreviousLevel > vLevel Then
-            Call Flush(mPreviousLevel)
+            For lLevel As Short = mPreviousLevel To vLevel + 1 Step -1
+                Call Flush(lLevel)
+            Next
             Call Push(vString, CStr(vLevel))
         End If
         mPreviousLevel = vLevel
@@ -171,6 +173,7 @@ Public Class LevelEventClass
         Catch ex As Exception
             mLoopSw.Pop()
             mLoopCount.Pop()
+            Throw
         End Try
     End Sub
 
@@ -247,9 +250,11 @@ Public Class LevelEventClass
 
         Call vData.Accept(Visitor)
 
-        ' Only LevelDown buffers, so only it needs the final flush into ReturnString.
+        ' Only LevelDown buffers, so only it needs the final flush of every level into ReturnString.
         If mEventMode = enumEventMode.LevelDown Then
-            Call Flush()
+            For lLevel As Short = mPreviousLevel To 1 Step -1
+                Call Flush(lLevel)
+            Next
         End If
 
     End Sub

@@ -21,7 +21,7 @@ Public Class LogOutClass
         End If
 
         With My.Computer.FileSystem
-            If .DirectoryExists(Path.GetDirectoryName(vFileName)) = False Then
+            If Path.GetDirectoryName(vFileName) <> "" AndAlso .DirectoryExists(Path.GetDirectoryName(vFileName)) = False Then
                 Call .CreateDirectory(Path.GetDirectoryName(vFileName))
             End If
         End With

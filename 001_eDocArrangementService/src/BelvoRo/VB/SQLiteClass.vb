@@ -236,8 +236,9 @@ Public Class SQLiteClass
 
     Public Overrides Function GetRecordCount(ByVal vSql As String) As Integer
         Dim mCmd As New SQLiteCommand(vSql, mConnection)
-        Dim mReader As SQLiteDataReader = mCmd.ExecuteReader()
+        Dim mReader As SQLiteDataReader = Nothing
         Try
+            mReader = mCmd.ExecuteReader()
             With mReader
                 While .Read()
                     ' Returns the first column of the first row; no rows give 0.

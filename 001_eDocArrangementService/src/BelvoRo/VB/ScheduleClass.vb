@@ -414,9 +414,10 @@ EndRoutine:
             If ewData.Exists("DayAdd") Then
                 wDayAdd = ewData.DataValue("DayAdd")
             End If
-            ' The search starts from the last check, not from now. An occurrence that falls
-            ' between two ticks is still found.
-            wChkTime = CDate(Format(GetNearestDayOfTheWeek(mBeforeTime, ewData.DataValue("DayOfWeek"), wNo, wDayAdd), "yyyy/MM/dd") & " " & ewData.DataValue("Time"))
+            ' The search starts from the last check, not from now, moved back by DayAdd so that
+            ' the weekday of a shifted date that falls on that day is still found. An occurrence
+            ' that falls between two ticks is still found.
+            wChkTime = CDate(Format(GetNearestDayOfTheWeek(DateAdd(DateInterval.Day, -wDayAdd, mBeforeTime), ewData.DataValue("DayOfWeek"), wNo, wDayAdd), "yyyy/MM/dd") & " " & ewData.DataValue("Time"))
             ewData = Nothing
         Else '日付シリアル
             wChkTime = CDate(vDataRef.DataValue("Time"))

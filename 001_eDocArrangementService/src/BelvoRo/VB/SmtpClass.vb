@@ -265,7 +265,8 @@ Public Class SmtpClass
 #End Region
 #Region "プロトコルネゴシエーション「FROM・TO・DATA」"
     Private Sub SendFrom()
-        SendAndReciveData("MAIL FROM:" & mMailMessage.From, "250")
+        ' Only the address, in angle brackets, as SendToSub1 takes it from each recipient.
+        SendAndReciveData("MAIL FROM:<" & Regex.Match(mMailMessage.From, "[^<\s]+@[^>\s]+").Value & ">", "250")
     End Sub
     Private Sub SendTo()
         SendToSub1(mMailMessage.To)
@@ -276,6 +277,7 @@ Public Class SmtpClass
         Dim mailAddress As String = ""
         Dim tKey As String
         For Each tKey In vData.Key
+            mailAddress = ""
             Dim mc As Match = Regex.Match(vData.DataValue(tKey), ".*?(?'mail'[^<\s]+@[^>\s]+).*?")
             If mc.Success Then
                 With mc.Groups
@@ -321,9 +323,9 @@ Public Class SmtpClass
         workData = vData
         workData &= "Content-Transfer-Encoding:" & " 7bit" & vbCrLf
         workData &= "Content-Type:" & " text/plain; charset=" & mMailMessage.CharSet & vbCrLf
-        ' A line holding just "." would end the DATA phase early, so it is doubled; the receiving
-        ' server strips one dot.
-        workData &= vbCrLf & Regex.Replace(mMailMessage.Body, "(?<=(^|\r\n))\.(?=\r\n|$)", "..") & vbCrLf
+        ' A line holding just "." would end the DATA phase early, so the dot that starts a line is
+        ' doubled; the receiving server strips one dot.
+        workData &= vbCrLf & Regex.Replace(mMailMessage.Body, "(?<=(^|\r\n))\.", "..") & vbCrLf
         '最後に、ピリオド一文字とCR、LF（"¥r\n"）で終える必要があります。
         workData &= "."
         Return workData
@@ -342,7 +344,7 @@ Public Class SmtpClass
         'Content-Transfer-Encoding:
         workData &= "Content-Transfer-Encoding:" & " 7bit" & vbCrLf
         ' Text
-        workData &= vbCrLf & Regex.Replace(mMailMessage.Body, "(?<=(^|\r\n))\.(?=\r\n|$)", "..") & vbCrLf & vbCrLf
+        workData &= vbCrLf & Regex.Replace(mMailMessage.Body, "(?<=(^|\r\n))\.", "..") & vbCrLf & vbCrLf
 
         Dim tKey As String
         With mMailMessage.Attachments

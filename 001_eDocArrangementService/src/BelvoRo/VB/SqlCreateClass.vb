@@ -200,11 +200,13 @@ Public Class SqlCreateClass
 
     Public Sub ClearItem()
         mItem.Clear()
+        mIndex.Clear()
     End Sub
 
     Public Sub ClearItemAndValue()
         mItem.Clear()
         mValue.Clear()
+        mIndex.Clear()
     End Sub
 
     Public Sub ClearOder()
@@ -306,10 +308,8 @@ Public Class SqlCreateClass
         End If
 
         Call AddArrayList(mItem, vItem, mIndex(vItem))
-        ' The value index is mValue.Count + 1 even when the item name was already pushed. So
-        ' pushing (a,1), (b,2), (a,3) leaves two items and three values, and
-        ' CreateInsert/CreateUpdate then throw on the count mismatch.
-        Call AddDataSub(vValue, mValue.Count + 1, vDataType)
+        ' The value takes the item's position, so pushing (a,1), (b,2), (a,3) leaves a=3, b=2.
+        Call AddDataSub(vValue, mIndex(vItem), vDataType)
     End Sub
 
     Public Sub AddOrder(ByVal aName As String, ByVal aOrder As enumOrder)
@@ -557,10 +557,11 @@ Public Class SqlCreateClass
         Dim i As Integer                         '繰り返し回数（多重ループなのでローカルな値で）
         Dim mOrderItem As String                 'ソート項目を一時的に格納
 
+        ' The lists are local, so those that AddTable loaded for the current table stay as they are.
         '存在するテーブル又はビューの名の一覧の取得
-        mTableList = mDatabase.GetTableList()
+        Dim mTableList As Dictionary(Of String, String) = mDatabase.GetTableList()
         '取り得る項目名のリストを取得
-        mItemList = mDatabase.GetTableItemList(vTable)
+        Dim mItemList As DataClass = mDatabase.GetTableItemList(vTable)
         '存在するテーブル一覧に無い場合はエラー
         If mTableList.ContainsKey(vTable) = False Then
             Throw New Exception("SqlCreateClass(CreateRank):存在しないテーブル又はビューをSQLに指定しました。")

@@ -48,7 +48,9 @@ Namespace BelvoRo.VB
             If Not IsNumeric(aValue) Then
                 Return "null"
             Else
-                Return aValue
+                ' The value is written back in plain form, so "1,000", "$5" and "&H10" become one
+                ' number in the SQL.
+                Return CDec(aValue).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
         End Function
 
@@ -94,7 +96,7 @@ Namespace BelvoRo.VB
 
             If aValue <> "" Then
                 Dim lTmpString As String = Replace(aValue, "/", "-")  ' スラッシュはハイフンにかきかえ
-                Return "'" & lTmpString & "'"
+                Return EscapeString(lTmpString)
             Else
                 Return "null"
             End If

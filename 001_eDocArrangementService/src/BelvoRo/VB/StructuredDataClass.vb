@@ -215,7 +215,7 @@ ManageError:
         If mDataType(vKey) = "THREAD" Then
             AddCollection(mDataValue, Value, vKey)
             Value.Parent = Me
-            Value.LevelNo = Me.LevelNo
+            Value.LevelNo = Me.LevelNo + 1
             Value.Name = vKey
         Else
             Err.Raise(6000, , "スレッドタイプ以外は設定できません。(StructuredDataClass Thread)")
@@ -771,7 +771,7 @@ ManageError:
                 lIndex = Me(vKey)
             Else
                 lSDC = New StructuredDataClass
-                lIndex = mDataValue.Count + 1
+                lIndex = Me(vKey)
             End If
         Else
             lSDC = New StructuredDataClass
@@ -1009,7 +1009,7 @@ ManageError:
     Function ExistsOfNo(ByRef vKey As Integer) As Boolean
         ' Exists 　存在チェック
         '（No指定可）
-        ExistsOfNo = mDataKey.Contains(vKey)
+        ExistsOfNo = vKey >= 1 And vKey <= mDataKey.Count
     End Function
 
     'Description = "キーで指定のパスの存在の確認を行います。"
@@ -1157,6 +1157,9 @@ ManageError:
         Dim lKey As String
 
         Dim lSDC As StructuredDataClass
+        If vThisSDC Is Nothing Then
+            vThisSDC = Me
+        End If
         lSDC = vThisSDC
         ' Name and the other fields are set inside the loop, so an empty source copies none of
         ' them.
