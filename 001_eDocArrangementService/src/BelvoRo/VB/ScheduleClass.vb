@@ -450,27 +450,25 @@ EndRoutine:
     '***************************************************************************
     Private Function GetNearestDayOfTheWeek(ByRef vDate As Date, ByRef vDayOfWeek As String, ByRef vWeekNo As Integer, ByRef vDayAdd As Integer) As Date
         Dim wNo As Integer = 0
-        Dim wW As FirstDayOfWeek
+        Dim wW As DayOfWeek
         Dim ewDate As Date
 
-        ' FirstDayOfWeek numbers are one higher than System.DayOfWeek (Sunday = 0), so these
-        ' values compare equal to the intended weekday. An unrecognised name leaves 0, which
-        ' matches Sunday.
+        ' An unrecognised name leaves Sunday.
         Select Case vDayOfWeek
             Case "日"
-                wW = FirstDayOfWeek.System
+                wW = DayOfWeek.Sunday
             Case "月"
-                wW = FirstDayOfWeek.Sunday
+                wW = DayOfWeek.Monday
             Case "火"
-                wW = FirstDayOfWeek.Monday
+                wW = DayOfWeek.Tuesday
             Case "水"
-                wW = FirstDayOfWeek.Tuesday
+                wW = DayOfWeek.Wednesday
             Case "木"
-                wW = FirstDayOfWeek.Wednesday
+                wW = DayOfWeek.Thursday
             Case "金"
-                wW = FirstDayOfWeek.Thursday
+                wW = DayOfWeek.Friday
             Case "土"
-                wW = FirstDayOfWeek.Friday
+                wW = DayOfWeek.Saturday
         End Select
         While True
             ' The search starts at vDate itself, so a matching weekday on that date returns that
