@@ -136,7 +136,6 @@ Public Class LevelAnalyzeClass
     Public Sub AnalyzeString(Optional ByRef vTargetString As String = "", Optional ByRef vStartString As String = "", Optional ByRef vEndString As String = "", Optional ByRef vSeparator As String = "")
         Dim pos As Integer
         Dim s As String
-        Dim SplitGyesoku As SplitClass
         Dim CurrentThread As DataClass
         Dim TargetThread As DataClass
 
@@ -193,8 +192,6 @@ Public Class LevelAnalyzeClass
         ' pos is the 1-based index in mTargetString of the first character not yet copied.
         pos = 1
         CurrentThread = mData
-
-        SplitGyesoku = New SplitClass
 
 
         For Each s In mAnalyzeData.Key
@@ -265,12 +262,12 @@ L0:
     ''' <param name="vWkString">データ文字列</param>
     ''' <param name="vSeparator">分離文字列</param>
     Private Sub AddString(ByRef vCurrentThread As DataClass, ByVal vWkString As String, ByRef vSeparator As String)
-        Dim GyesokuKey As String
-        Dim GyesokuData As DataClass
-        Dim SplitGyesoku As SplitClass
+        Dim LineKey As String
+        Dim LineData As DataClass
+        Dim SplitLine As SplitClass
 
 
-        SplitGyesoku = New SplitClass
+        SplitLine = New SplitClass
 
         ' DeleteString is always used as a regular expression, even when RegEx is False, and is
         ' removed before splitting.
@@ -281,14 +278,14 @@ L0:
         ' With a separator, each piece becomes its own entry in the order SplitClass returns them.
         ' Without one, the whole text is a single entry.
         If vSeparator.Length <> 0 Then
-            SplitGyesoku.Data.Clear()
-            SplitGyesoku.SplitRegex(vWkString, vSeparator)
+            SplitLine.Data.Clear()
+            SplitLine.SplitRegex(vWkString, vSeparator)
             '分離した行を追加
-            GyesokuData = SplitGyesoku.Data
-            For Each GyesokuKey In GyesokuData.Key
-                vCurrentThread.AddData(GyesokuData.DataValue(GyesokuKey))
+            LineData = SplitLine.Data
+            For Each LineKey In LineData.Key
+                vCurrentThread.AddData(LineData.DataValue(LineKey))
             Next
-            GyesokuData = Nothing
+            LineData = Nothing
         Else
             '行そのままの場合
             vCurrentThread.AddData(vWkString)
@@ -391,22 +388,19 @@ L0:
     ''' <returns>開始タグと終了タグの数が一致した場合True</returns>
     Private Function PreAnalyzeCheck() As Boolean
         Dim k As Object
-        Dim tg As DataClass
         ' Short counters overflow beyond 32767 tags of one kind. Only totals are compared, not
         ' their order.
         Dim startcnt As Short
         Dim endcnt As Short
 
-        tg = mAnalyzeData
-        For Each k In tg.Key
-            If tg.Thread(k).DataValue("Type") = "Start" Then
+        For Each k In mAnalyzeData.Key
+            If mAnalyzeData.Thread(k).DataValue("Type") = "Start" Then
                 startcnt = startcnt + 1
             End If
-            If tg.Thread(k).DataValue("Type") = "End" Then
+            If mAnalyzeData.Thread(k).DataValue("Type") = "End" Then
                 endcnt = endcnt + 1
             End If
         Next
-        tg = Nothing
 
         If startcnt = endcnt Then
             mAnalyzeError = ""
@@ -427,7 +421,6 @@ L0:
         Dim k As String
         Dim prevType As String
         Dim prevNo As Integer
-        Dim tg As DataClass
         Dim deletetg As DataClass
         Dim deleteno As Integer
 
@@ -468,15 +461,13 @@ L0:
             deletetg.AddData(prevNo)
         End If
 
-        tg = deletetg
         ' Removal runs from the highest position down, so lower numbers stay valid while entries
         ' are removed.
-        tg.Reverse()
-        For Each k In tg.Key
-            deleteno = tg.DataValue(k)
+        deletetg.Reverse()
+        For Each k In deletetg.Key
+            deleteno = deletetg.DataValue(k)
             mAnalyzeData.RemoveDataOfNumber(deleteno)
         Next
-        tg = Nothing
         deletetg = Nothing
     End Sub
 

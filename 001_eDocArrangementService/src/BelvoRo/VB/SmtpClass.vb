@@ -228,10 +228,9 @@ Public Class SmtpClass
         ' This is the fixed overhead of one encoded word "=?charset?B?...?=". For "utf-8" it is 12
         ' characters.
         Dim headerLength As Integer = ("=?" & mMailMessage.CharSet & "?B" & "??=").Length
-        Dim selLength As Integer = headerLength
         ' 75 is the length limit for one encoded word. For example, 20 bytes give 7 groups of 4
         ' Base64 characters, and 28 + 12 = 40, so one word is enough.
-        If selLength + CommonLibClass.RoundUp(VBase64Length / 3) * 4 > 75 Then
+        If headerLength + CommonLibClass.RoundUp(VBase64Length / 3) * 4 > 75 Then
             Dim splitClass As New SplitClass
             'ヘッダ分を減らした長さでBase64をかけるベースの文字数です
             Dim base64BaseLen As Integer = (75 - headerLength) \ 6

@@ -25,8 +25,7 @@ Public Class SqlBlockClass
             mLogicalOperator = Value
         End Set
         Get
-            Dim ret As String = mLogicalOperator
-            Return ret
+            Return mLogicalOperator
         End Get
     End Property
     ''' <summary>
@@ -38,8 +37,7 @@ Public Class SqlBlockClass
             mBlockName = Value
         End Set
         Get
-            Dim ret As String = mBlockName
-            Return ret
+            Return mBlockName
         End Get
     End Property
     ''' <summary>
@@ -52,8 +50,7 @@ Public Class SqlBlockClass
             mOptionValue = Value
         End Set
         Get
-            Dim ret As String = mOptionValue
-            Return ret
+            Return mOptionValue
         End Get
     End Property
     Public Sub New(ByVal vRefSqlCreate As SqlCreateClass)
@@ -73,7 +70,6 @@ Public Class SqlBlockClass
                            Optional ByVal vValue As String = "", _
                            Optional ByVal vType As SqlCreateClass.enumDataType = SqlCreateClass.enumDataType.T_STRING, _
                            Optional ByVal vLikeFormat As String = "")
-        Dim SessionID As String = ""
         If vOperator = "" Then
             ' With no operator, the item name is taken as a finished expression and added without
             ' the item check or escaping.

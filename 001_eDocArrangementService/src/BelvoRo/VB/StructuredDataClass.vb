@@ -67,7 +67,6 @@ Public Class StructuredDataClass
             'DataNo
             On Error GoTo ManageError
             Dim lNo As Integer
-            Dim IoCnt As Integer
 
             For lNo = 1 To mDataKey.Count
                 If CStr(mDataKey(lNo)) = vKey Then Exit For
@@ -89,17 +88,15 @@ ManageError:
                 DataNo = 0
                 Exit Property
             End If
-            DataNo = IoCnt
+            DataNo = 0
         End Get
     End Property
 
     'Description = "データタイプ"
     ReadOnly Property DataType(ByVal vKey As String) As String
         Get
-            Dim lColl As Collection
-            lColl = mDataType
-            If lColl.Contains(vKey) = True Then
-                DataType = lColl(vKey)
+            If mDataType.Contains(vKey) = True Then
+                DataType = mDataType(vKey)
             Else
                 DataType = ""
             End If
@@ -110,10 +107,8 @@ ManageError:
     'Description = "データのキー"
     ReadOnly Property DataKey(ByVal vKey As String) As String
         Get
-            Dim lColl As Collection
-            lColl = mDataKey
-            If lColl.Contains(vKey) = True Then
-                DataKey = lColl(vKey)
+            If mDataKey.Contains(vKey) = True Then
+                DataKey = mDataKey(vKey)
             Else
                 DataKey = ""
             End If
@@ -126,11 +121,9 @@ ManageError:
         Get
             ' Gives "" for a missing key and for REF or THREAD entries, so "" cannot tell an empty
             ' value from an absent one.
-            Dim lColl As Collection
-            lColl = mDataValue
-            If lColl.Contains(vKey) = True Then
+            If mDataValue.Contains(vKey) = True Then
                 If CStr(mDataType(vKey)) = "DATA" Then
-                    DataValue = lColl(vKey)
+                    DataValue = mDataValue(vKey)
                 Else
                     DataValue = ""
                 End If
@@ -169,11 +162,9 @@ ManageError:
     'Description = "データタイプが：Referenceの場合、データの内容"
     ReadOnly Property DataReference(ByVal vKey As String)
         Get
-            Dim lColl As Collection
-            lColl = mDataValue
-            If lColl.Contains(vKey) = True Then
+            If mDataValue.Contains(vKey) = True Then
                 If CStr(mDataType(vKey)) = "REF" Then
-                    DataReference = lColl(vKey)
+                    DataReference = mDataValue(vKey)
                 Else
                     DataReference = Nothing
                 End If
@@ -385,9 +376,7 @@ ManageError:
     'Description = "データの最大数（スレッド、データ全て含む）"
     ReadOnly Property Count() As Integer
         Get
-            Dim lCount As Integer
-            lCount = mDataValue.Count
-            Count = lCount
+            Count = mDataValue.Count
         End Get
     End Property
 
@@ -592,11 +581,9 @@ ManageError:
     ReadOnly Property RefDataKey() As Collection
         Get
             'RefDataKey
-            Dim lColl As Collection
             ' Returns the internal key Collection itself, so changes made through it desynchronise
             ' the three collections.
-            lColl = mDataKey
-            RefDataKey = lColl
+            RefDataKey = mDataKey
         End Get
     End Property
 
