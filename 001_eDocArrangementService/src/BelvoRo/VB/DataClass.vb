@@ -948,12 +948,12 @@ Public Class DataClass
     '＄仕様書 Clone
     Public Function Clone(Optional ByRef vThisDC As DataClass = Nothing, Optional ByRef vDC As DataClass = Nothing) As DataClass
         Dim skey As String
-        Dim rDelegate As DataClass = Nothing
+        Dim rCopy As DataClass = Nothing
         ' Only the outermost call creates and returns the copy. Recursive calls fill the node
         ' passed in and return Nothing.
         If vDC Is Nothing Then
             vDC = New DataClass
-            rDelegate = vDC
+            rCopy = vDC
         End If
         If vThisDC Is Nothing Then
             vThisDC = Me
@@ -976,14 +976,14 @@ Public Class DataClass
                 End If
             Next
         End With
-        Return rDelegate
+        Return rCopy
     End Function
     Public Function Clone2(ByVal vLevel As Integer, Optional ByVal vThisDC As DataClass = Nothing, Optional ByVal vDC As DataClass = Nothing) As DataClass
         Dim skey As String
-        Dim rDelegate As DataClass = Nothing
+        Dim rCopy As DataClass = Nothing
         If vDC Is Nothing Then
             vDC = New DataClass
-            rDelegate = vDC
+            rCopy = vDC
         End If
         If vThisDC Is Nothing Then
             vThisDC = Me
@@ -1004,7 +1004,7 @@ Public Class DataClass
                 End If
             Next
         End With
-        Return rDelegate
+        Return rCopy
     End Function
 
     '＄仕様書 Accept

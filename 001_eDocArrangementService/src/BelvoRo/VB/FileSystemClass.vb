@@ -335,7 +335,7 @@ Namespace BelvoRo.VB
             End If
         End Sub
 
-        Private Sub SetOptionOfDate2(ByRef vThread As DataClass, ByRef vFullPath As String)
+        Private Sub SetOptionOfDateToThread(ByRef vThread As DataClass, ByRef vFullPath As String)
             If (mFindOption And eFindOption.CreationTime) = eFindOption.CreationTime Then
                 vThread.AddData(Format(File.GetCreationTime(vFullPath), "yyyy/MM/dd HH:mm:ss"), eProperty.CreationTime)
             End If
@@ -377,7 +377,7 @@ Namespace BelvoRo.VB
                     vThread = mData.CreateThread
                     vThread.AddData(fName, eProperty.FullPath)
 
-                    Call SetOptionOfDate2(vThread, fName)
+                    Call SetOptionOfDateToThread(vThread, fName)
 
                     If (mFindOption And eFindOption.FileSize) = eFindOption.FileSize Then
                         fi = New IO.FileInfo(fName)
@@ -474,7 +474,7 @@ Namespace BelvoRo.VB
             vThread = mData.CreateThread
             With vThread
                 .AddData(vPath, eProperty.FullPath)
-                SetOptionOfDate2(vThread, vPath)
+                SetOptionOfDateToThread(vThread, vPath)
 
                 If (mFindOption And eFindOption.FolderSize) = eFindOption.FolderSize Then
                     Dim di As DirectoryInfo = New DirectoryInfo(vPath)

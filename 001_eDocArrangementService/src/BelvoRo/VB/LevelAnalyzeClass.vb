@@ -300,15 +300,15 @@ L0:
     Private Sub PreAnalyze()
         ' Compared after escaping, so tags that are equal in plain mode stay equal.
         If mStartPattern = mEndPattern Then
-            PreAnalyze_Sub2()
+            PreAnalyzeOfSameTags()
         Else
-            PreAnalyze_Sub1()
+            PreAnalyzeOfDifferentTags()
         End If
     End Sub
     ''' <summary>
     ''' 開始終了変数が異なる場合の事前分析
     ''' </summary>
-    Private Sub PreAnalyze_Sub1()
+    Private Sub PreAnalyzeOfDifferentTags()
         Dim rgx As System.Text.RegularExpressions.Regex
         Dim mc As System.Text.RegularExpressions.Match
         Dim tg As DataClass
@@ -352,7 +352,7 @@ L0:
     ''' <summary>
     ''' 開始終了変数が同一の場合の事前分析
     ''' </summary>
-    Private Sub PreAnalyze_Sub2()
+    Private Sub PreAnalyzeOfSameTags()
         Dim mc As System.Text.RegularExpressions.Match
         Dim rgx As System.Text.RegularExpressions.Regex
         Dim tg As DataClass

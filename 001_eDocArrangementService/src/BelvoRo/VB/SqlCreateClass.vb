@@ -348,9 +348,9 @@ Public Class SqlCreateClass
         Dim mArrayItem As String()
         ReDim mArrayItem(mItem.Count - 1)
         Dim mTmpValue As String
-        Dim mTmp2Item As String
-        For Each mTmp2Item In mItem
-            mArrayItem(mI) = mTmp2Item
+        Dim mTmpItem As String
+        For Each mTmpItem In mItem
+            mArrayItem(mI) = mTmpItem
             mI += 1
         Next
         ' Item 作成/追加

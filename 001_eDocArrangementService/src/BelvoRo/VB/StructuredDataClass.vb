@@ -1487,7 +1487,7 @@ ManageError:
             If vKey = "" Then
                 If Compare(q, p, vMode, vType, vCompareType) < 0 Then Swap(q, p)
             Else
-                If Compare2(q, p, vMode, vKey, vCompareType) < 0 Then Swap(q, p)
+                If CompareThreadValue(q, p, vMode, vKey, vCompareType) < 0 Then Swap(q, p)
             End If
             Exit Sub
         End If
@@ -1498,8 +1498,8 @@ ManageError:
                 Do While Compare(i, K, vMode, vType, vCompareType) < 0 : i = i + 1 : Loop
                 Do While Compare(K, j, vMode, vType, vCompareType) < 0 : j = j - 1 : Loop
             Else
-                Do While Compare2(i, K, vMode, vKey, vCompareType) < 0 : i = i + 1 : Loop
-                Do While Compare2(K, j, vMode, vKey, vCompareType) < 0 : j = j - 1 : Loop
+                Do While CompareThreadValue(i, K, vMode, vKey, vCompareType) < 0 : i = i + 1 : Loop
+                Do While CompareThreadValue(K, j, vMode, vKey, vCompareType) < 0 : j = j - 1 : Loop
             End If
             If i >= j Then Exit Do
             Swap(j, i)
@@ -1585,26 +1585,26 @@ ManageError:
     End Function
 
     'Description = "ソート用の比較関数のため変更してはいけない。"
-    Private Function Compare2(ByVal vValue1 As Long, ByVal vValue2 As Long, ByVal vMode As String, ByVal vKey As String, Optional ByVal vCompareType As String = "") As Integer
+    Private Function CompareThreadValue(ByVal vValue1 As Long, ByVal vValue2 As Long, ByVal vMode As String, ByVal vKey As String, Optional ByVal vCompareType As String = "") As Integer
         If vMode = "DEC" Then
             If vCompareType = "String" Then
-                If ThreadOfNumber(vValue1).DataValue(vKey) < ThreadOfNumber(vValue2).DataValue(vKey) Then Compare2 = 1 : Exit Function
-                If ThreadOfNumber(vValue1).DataValue(vKey) = ThreadOfNumber(vValue2).DataValue(vKey) Then Compare2 = 0 : Exit Function
-                Compare2 = -1
+                If ThreadOfNumber(vValue1).DataValue(vKey) < ThreadOfNumber(vValue2).DataValue(vKey) Then CompareThreadValue = 1 : Exit Function
+                If ThreadOfNumber(vValue1).DataValue(vKey) = ThreadOfNumber(vValue2).DataValue(vKey) Then CompareThreadValue = 0 : Exit Function
+                CompareThreadValue = -1
             ElseIf vCompareType = "Integer" Then
-                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) < CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then Compare2 = 1 : Exit Function
-                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) = CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then Compare2 = 0 : Exit Function
-                Compare2 = -1
+                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) < CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then CompareThreadValue = 1 : Exit Function
+                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) = CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then CompareThreadValue = 0 : Exit Function
+                CompareThreadValue = -1
             End If
         Else
             If vCompareType = "String" Then
-                If ThreadOfNumber(vValue1).DataValue(vKey) > ThreadOfNumber(vValue2).DataValue(vKey) Then Compare2 = 1 : Exit Function
-                If ThreadOfNumber(vValue1).DataValue(vKey) = ThreadOfNumber(vValue2).DataValue(vKey) Then Compare2 = 0 : Exit Function
-                Compare2 = -1
+                If ThreadOfNumber(vValue1).DataValue(vKey) > ThreadOfNumber(vValue2).DataValue(vKey) Then CompareThreadValue = 1 : Exit Function
+                If ThreadOfNumber(vValue1).DataValue(vKey) = ThreadOfNumber(vValue2).DataValue(vKey) Then CompareThreadValue = 0 : Exit Function
+                CompareThreadValue = -1
             ElseIf vCompareType = "Integer" Then
-                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) > CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then Compare2 = 1 : Exit Function
-                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) = CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then Compare2 = 0 : Exit Function
-                Compare2 = -1
+                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) > CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then CompareThreadValue = 1 : Exit Function
+                If CLng(ThreadOfNumber(vValue1).DataValue(vKey)) = CLng(ThreadOfNumber(vValue2).DataValue(vKey)) Then CompareThreadValue = 0 : Exit Function
+                CompareThreadValue = -1
             End If
         End If
     End Function
