@@ -630,7 +630,7 @@ Public Class ServiceMain
                     End If
 
                     vStep = "GetFileList_下位フォルダセット"
-                    vFindOpt = 0
+                    vFindOpt = FileSystemClass.eFindOption.None
                     If .Exists("chkScheduleSubFolder") = True Then
                         If .Thread("chkScheduleSubFolder").DataValue("Value") = "1" Then
                             vFindOpt = FileSystemClass.eFindOption.SearchSubFolder

@@ -809,7 +809,7 @@ Public Class DataClass
     End Function
 
     '＄仕様書 CreateThreadOfPath
-    Public Function CreateThreadOfPath(ByVal vPath As String, Optional ByVal vKeyMode As DataClass.eKeyType = 0) As DataClass
+    Public Function CreateThreadOfPath(ByVal vPath As String, Optional ByVal vKeyMode As DataClass.eKeyType = DataClass.eKeyType.Name) As DataClass
 
         Dim step_ As String = ""
 
