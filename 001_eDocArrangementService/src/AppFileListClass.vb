@@ -156,7 +156,7 @@ Public Class AppFileListClass
     Private Function GetProcNoSub(ByVal vProcName As String) As Integer
         Dim aSqlCreateClass As New BelvoRo.VB.SqlCreateClass(New BelvoRo.VB.SqlModuleSQLite, Me.mSQL)
         Dim aProcNo As Integer = -1
-        Dim aReader As BelvoRo.VB.MySQLiteDataReader
+        Dim aReader As BelvoRo.VB.BaseDataReader
 
         With aSqlCreateClass
             .AddTable(TABLE_PROC_NO)
@@ -165,7 +165,7 @@ Public Class AppFileListClass
                 .AddOperator("ProcName", "=", vProcName, BelvoRo.VB.SqlCreateClass.enumDataType.T_STRING, "")
             End With
             .Where = .Block("条件", "SqlBlockClassNullString", "").CreateWhere
-            aReader = CType(Me.mSQL.GetReader(.CreateSelect), BelvoRo.VB.MySQLiteDataReader)
+            aReader = Me.mSQL.GetReader(.CreateSelect)
             With aReader
                 ' ProcName is UNIQUE, so at most one row comes back, and the first is taken.
                 Do While .Read

@@ -17,7 +17,7 @@ Public MustInherit Class BaseDatabase
     Public MustOverride Function GetReader(ByVal vSQL As String) As BaseDataReader
     Public MustOverride Sub Read(ByVal aReadAfter As ReadAfter, ByVal aSql As String)
     ''' <summary>
-    ''' Lets callers create a table only when it is absent, as FileListClass does at start-up.
+    ''' Lets callers create a table only when it is absent, as AppFileListClass does at start-up.
     ''' </summary>
     Public MustOverride Function ExistsTable(ByVal vTableName As String) As Boolean
     Public MustOverride Function GetTableList() As Dictionary(Of String, String)
