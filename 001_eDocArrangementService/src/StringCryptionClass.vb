@@ -27,7 +27,7 @@ Class StringCryptionClass
             ReplaceTalbe = mReplaceTalbe
         End Get
         Set(ByVal Value As String)
-            Dim ErrCount As Short
+            Dim Counter As Short
             Dim TmpCollect As New Collection
             On Error GoTo WriteError                            ' TABLE異常処理
             If Len(Value) <> 10 Then
@@ -35,9 +35,9 @@ Class StringCryptionClass
                 Exit Property
             End If
 
-            For ErrCount = 1 To Len(Value)                      ' COLLECTにTABLE登録
-                TmpCollect.Add(CStr(ErrCount - 1), Mid(Value, ErrCount, 1))
-            Next ErrCount
+            For Counter = 1 To Len(Value)                      ' COLLECTにTABLE登録
+                TmpCollect.Add(CStr(Counter - 1), Mid(Value, Counter, 1))
+            Next Counter
 
             mReplaceTalbe = Value                               ' TABLEセット
             TmpCollect = Nothing
@@ -124,18 +124,18 @@ DecError:
     ''' </summary>
     ''' <returns>2番目の説明</returns>
     Private Function StrToInt(ByRef vString As String) As String
-        Dim ErrCount As Short
+        Dim Counter As Short
         Dim TmpString As String
         Dim TmpCollect As New Collection
         StrToInt = ""
         TmpString = ""
         On Error GoTo EnCError
-        For ErrCount = 1 To Len(mReplaceTalbe)                      ' COLLECTにTABLE登録
-            TmpCollect.Add(CStr(ErrCount - 1), Mid(mReplaceTalbe, ErrCount, 1))
-        Next ErrCount
-        For ErrCount = 1 To Len(vString)
-            TmpString = TmpString & TmpCollect.Item(Mid(vString, ErrCount, 1))
-        Next ErrCount
+        For Counter = 1 To Len(mReplaceTalbe)                      ' COLLECTにTABLE登録
+            TmpCollect.Add(CStr(Counter - 1), Mid(mReplaceTalbe, Counter, 1))
+        Next Counter
+        For Counter = 1 To Len(vString)
+            TmpString = TmpString & TmpCollect.Item(Mid(vString, Counter, 1))
+        Next Counter
         TmpCollect = Nothing
         Return TmpString
 EnCError:

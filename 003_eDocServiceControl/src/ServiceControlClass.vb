@@ -57,15 +57,15 @@ Public Class ServiceControlClass
 
             Dim ctrl() As ServiceController = ServiceController.GetServices()
 
-            Dim b As Boolean = False
+            Dim found As Boolean = False
 
             For index As Integer = 0 To ctrl.Length - 1
                 If String.Equals(ctrl(index).ServiceName, vServiceName, StringComparison.OrdinalIgnoreCase) Then
-                    b = True
+                    found = True
                 End If
             Next
 
-            If b = False Then
+            If found = False Then
                 ' Clearing the controller makes a failed lookup also drop any earlier service, so
                 ' Exists then returns False.
                 mServiceCtrl = Nothing
