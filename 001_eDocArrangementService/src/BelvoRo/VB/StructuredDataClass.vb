@@ -83,11 +83,7 @@ Public Class StructuredDataClass
             Exit Property
 
 ManageError:
-            If Err.Number = 5 Then
-                'パターン１：データがない場合
-                DataNo = 0
-                Exit Property
-            End If
+            'パターン１：データがない場合（ほかのエラーも 0）
             DataNo = 0
         End Get
     End Property
